@@ -1,0 +1,6 @@
+''' <summary>
+''' Controls are built in the designer part; Cancel returns DialogResult.Cancel.
+''' </summary>
+Friend Class Form1
+
+End Class
