@@ -432,6 +432,7 @@ Public Class KillFrenzy
                 VehicleKillFrenzy = 0
                 IntergalacticVariables.FrenzyStarted = True
                 RaiseEvent FrenzyCreated(FrInfo)
+                XPickup = Nothing
             End If
         End If
         'Create an event that frenzy has elasped
@@ -462,8 +463,6 @@ Public Class KillFrenzy
     End Sub
     Sub iTimer() Handles Me.Tick
 
-        CheckPickup()
-        WatchVehicle()
         ' Setting FrenzyStarted to False anywhere, on success or on timeout, ends the frenzy on
         ' the next tick. FTimerCreated makes sure this fires only once the frenzy has actually
         ' been set up.
@@ -471,6 +470,8 @@ Public Class KillFrenzy
             Dim FrInfo As New FrenzyArgs("Unloading frenzy scripts", 0)
             RaiseEvent FrenzysStopped(FrInfo)
         End If
+        CheckPickup()
+        WatchVehicle()
 
     End Sub
 
