@@ -269,7 +269,7 @@ Public Module IntergalacticVariables
                 End If
 
                 If I_IS_VALID_MISSION_CHARACTER(CInt(Param1)) Then
-                    Native.Function.Call("TASK_SEEK_COVER_FROM_PED", iChar, Param1, 2000)
+                    Native.Function.Call("TASK_SEEK_COVER_FROM_PED", iChar, MISSION_PEDS_NEW(CInt(Param1)).PedHandler, 2000)
                 ElseIf Param1 = -1 Then
                     Native.Function.Call("TASK_SEEK_COVER_FROM_PED", iChar, Game.LocalPlayer.Character, 2000)
                 End If
@@ -404,8 +404,8 @@ Public Module IntergalacticVariables
                 Dim PointTwo As Vector3 = iVictimVehicle.Position
 
                 ' This fires only inside a distance window. With the default of 30 it reacts at 25
-                ' units, but not at 8 or 35. The followed vehicle's Distance flag must also be 0.
-                If PointOne.DistanceTo(PointTwo) < iDistanceToTrigger And PointOne.DistanceTo(PointTwo) > 10 And iVictimVehicle.Metadata.Distance = 0 Then 'two seconds delay
+                ' units, but not at 8 or 35. The chaser's Distance flag must also be 0.
+                If PointOne.DistanceTo(PointTwo) < iDistanceToTrigger And PointOne.DistanceTo(PointTwo) > 10 And iVehicle.Metadata.Distance = 0 Then 'two seconds delay
                     Dim Destination As Vector3 = iVictimVehicle.Position
                     Dim iDestinationToUse As Vector3 = World.GetNextPositionOnStreet(Destination.Around(9))
                     ' iType maps onto CarTempActions codes, each run for 1000 ms: 0→1, 1→6, 2→4,
@@ -535,14 +535,14 @@ Public Module IntergalacticVariables
                         WriteBuffer.Append(objReader1.ReadToEnd)
                     End If
 
-                    If AddTime = True Then
-                        WriteBuffer.AppendLine(SCRIPT_WROTE_LINES & " " & wData & " @ " & Date.Now)
-                    Else
-                        WriteBuffer.AppendLine(wData)
-                    End If
-
                 End Using
             Next
+
+            If AddTime = True Then
+                WriteBuffer.AppendLine(SCRIPT_WROTE_LINES & " " & wData & " @ " & Date.Now)
+            Else
+                WriteBuffer.AppendLine(wData)
+            End If
 
             Using obJWriter1 As New IO.StreamWriter(Path & "\" & wFileName) 'we overwrite the orginal file
                 obJWriter1.Write(WriteBuffer.ToString)
@@ -575,17 +575,17 @@ Public Module IntergalacticVariables
                         WriteBuffer.Append(objReader.ReadToEnd)
                     End If
 
-                    If AddTime = True Then
-                        ' SCRIPT_WROTE_LINES was already incremented, so the first line of a
-                        ' session is numbered 1, e.g. "1 CREATE MISSION : FINISHED @ " followed by
-                        ' the current date and time.
-                        WriteBuffer.AppendLine(SCRIPT_WROTE_LINES & " " & wData & " @ " & Date.Now)
-                    Else
-                        WriteBuffer.AppendLine(wData)
-                    End If
-
                 End Using
             Next
+
+            If AddTime = True Then
+                ' SCRIPT_WROTE_LINES was already incremented, so the first line of a
+                ' session is numbered 1, e.g. "1 CREATE MISSION : FINISHED @ " followed by
+                ' the current date and time.
+                WriteBuffer.AppendLine(SCRIPT_WROTE_LINES & " " & wData & " @ " & Date.Now)
+            Else
+                WriteBuffer.AppendLine(wData)
+            End If
 
             Using obJWriter As New IO.StreamWriter(Path & "\" & wFileName) 'we overwrite the orginal file
                 obJWriter.Write(WriteBuffer.ToString)
@@ -1505,6 +1505,7 @@ Public Module IntergalacticVariables
         Public Function AddLight(Optional ByVal iRange As Single = 0, Optional ByVal iColor As Drawing.Color = Nothing) As Boolean
             If ObjectHandler = Nothing Then Return False
             Dim newLight As New GTA.Light
+            newLight.Color = Color.Azure
             If iColor <> Nothing Then
                 newLight.Color = iColor
             End If
@@ -1512,7 +1513,6 @@ Public Module IntergalacticVariables
                 newLight.Range = iRange
             End If
             newLight.Position = ObjectHandler.Position
-            newLight.Color = Color.Azure
             newLight.Enabled = True
             Me.Light = newLight
             newLight = Nothing
@@ -1601,7 +1601,7 @@ Public Module IntergalacticVariables
             Case FrenzyInfo.SinceRanLight
                 Line = Native.Function.Call(Of Integer)("GET_TIME_SINCE_PLAYER_RAN_LIGHT", Game.LocalPlayer.Index)
             Case FrenzyInfo.SinceHitObject
-                Line = Native.Function.Call(Of Integer)("GET_TIME_SINCE_PLAYER_HIT_OBJECT ", Game.LocalPlayer.Index)
+                Line = Native.Function.Call(Of Integer)("GET_TIME_SINCE_PLAYER_HIT_OBJECT", Game.LocalPlayer.Index)
             Case FrenzyInfo.SinceHitBuilding
                 Line = Native.Function.Call(Of Integer)("GET_TIME_SINCE_PLAYER_HIT_BUILDING", Game.LocalPlayer.Index)
             Case FrenzyInfo.SinceHitCar
