@@ -44,8 +44,8 @@ Namespace GTA
 
         ''' <summary>Milliseconds since the player's event, or since the start where there was none.</summary>
         Friend Shared Function TimeSince(ByVal what As String) As Integer
-            Dim at As Date = Started
-            Events.TryGetValue(what, at)
+            Dim at As Date
+            If Not Events.TryGetValue(what, at) Then at = Started
             Return CInt((Date.Now - at).TotalMilliseconds)
         End Function
 
