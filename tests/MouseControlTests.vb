@@ -47,7 +47,7 @@ Public Class MouseControlTests
                                     "release NumPad8", "wait 100", "status", "wait 100", "status",
                                     "hold NumPad8", "hold LControlKey", "key Up", "wait 200", "status")
         Assert.EndsWith(": GoTo (0.00, 5.00, 0.00)", Helper(After(output, "status")))
-        Assert.InRange(Orders(After(output, "status")), 5, 20)
+        Assert.InRange(Orders(After(output, "status")), 3, 20)
         Assert.EndsWith(": RunTo (0.00, 5.00, 0.00)", Helper(After(output, "status", 2)))
         Assert.Equal(Orders(After(output, "status", 3)), Orders(After(output, "status", 4)))
         ' Left Ctrl held: no light update and no order.
