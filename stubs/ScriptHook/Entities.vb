@@ -90,15 +90,10 @@ Namespace GTA
             Return New Blip(Me)
         End Function
 
-        ''' <summary>The position plus the offset turned by the heading (degrees, 0 along +Y).</summary>
+        ''' <summary>The position plus the offset: nothing in this world turns, so every heading is 0 (along +Y).</summary>
         Public Function GetOffsetPosition(ByVal offset As Vector3) As Vector3
-            Dim h As Double = Heading * Math.PI / 180
-            Return New Vector3(CSng(Position.X + offset.X * Math.Cos(h) - offset.Y * Math.Sin(h)),
-                               CSng(Position.Y + offset.X * Math.Sin(h) + offset.Y * Math.Cos(h)),
-                               Position.Z + offset.Z)
+            Return New Vector3(Position.X + offset.X, Position.Y + offset.Y, Position.Z + offset.Z)
         End Function
-
-        Friend Property Heading As Single
 
         Public Shared Operator =(ByVal a As Entity, ByVal b As Entity) As Boolean
             Return a Is b

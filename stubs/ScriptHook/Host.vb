@@ -91,21 +91,21 @@ Namespace GTA
                 Select Case If(words.Length = 0, "", words(0))
                     Case ""
                     Case "key"
-                        Dim keys As Keys() = words(1).Split("+"c).Select(Function(k) CType([Enum].Parse(GetType(Keys), k, True), Keys)).ToArray()
+                        Dim keys As Keys() = words(1).Split("+"c).Select(AddressOf ParseKey).ToArray()
                         Held.UnionWith(keys.Take(keys.Length - 1))
                         For Each script As Script In Scripts
                             script.PostKeyUp(keys.Last())
                         Next
                         Held.ExceptWith(keys)
                     Case "hold"
-                        Held.Add(CType([Enum].Parse(GetType(Keys), words(1), True), Keys))
+                        Held.Add(ParseKey(words(1)))
                     Case "release"
-                        Held.Remove(CType([Enum].Parse(GetType(Keys), words(1), True), Keys))
+                        Held.Remove(ParseKey(words(1)))
                     Case "wait"
                         WaitUntil = Date.Now.AddMilliseconds(CInt(words(1)))
                     Case "goto"
                         If words(1) = "pickup" Then
-                            Dim pickup As Pickup = World.All(Of Pickup)().OrderBy(Function(p) p.Position.DistanceTo(player.Position)).FirstOrDefault()
+                            Dim pickup As Pickup = World.Closest(Of Pickup)(player.Position, Single.MaxValue, Function(p) True)
                             If pickup Is Nothing Then Throw New InvalidOperationException("no pickup")
                             MovePlayer(pickup.Position)
                         Else
@@ -122,7 +122,7 @@ Namespace GTA
                         End If
                         Console.WriteLine("SPAWNED: " & thing.Describe())
                     Case "enter"
-                        Dim car As Vehicle = World.All(Of Vehicle)().OrderBy(Function(v) v.Position.DistanceTo(player.Position)).FirstOrDefault()
+                        Dim car As Vehicle = World.Closest(Of Vehicle)(player.Position, Single.MaxValue, Function(v) True)
                         If car Is Nothing Then Throw New InvalidOperationException("no car")
                         player.Seat(car)
                     Case "exit"
@@ -151,6 +151,10 @@ Namespace GTA
                 Console.WriteLine("cannot: " & ex.Message)
             End Try
         End Sub
+
+        Private Shared Function ParseKey(ByVal name As String) As Keys
+            Return CType([Enum].Parse(GetType(Keys), name, True), Keys)
+        End Function
 
         Private Shared Sub MovePlayer(ByVal position As Vector3)
             Dim player As Ped = World.Player.Character

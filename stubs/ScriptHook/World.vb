@@ -16,8 +16,7 @@ Namespace GTA
 
         Friend Shared Function Add(ByVal thing As Object) As Integer
             Things.Add(thing)
-            LastHandle += 1
-            Return LastHandle
+            Return NewHandle()
         End Function
 
         Friend Shared Sub Remove(ByVal thing As Object)
@@ -55,7 +54,7 @@ Namespace GTA
             Next
         End Function
 
-        Private Shared Function Closest(Of T As Entity)(ByVal position As Vector3, ByVal radius As Single, ByVal fits As Func(Of T, Boolean)) As T
+        Friend Shared Function Closest(Of T As Entity)(ByVal position As Vector3, ByVal radius As Single, ByVal fits As Func(Of T, Boolean)) As T
             Return All(Of T)().Where(Function(e) e IsNot Player.Character AndAlso fits(e) AndAlso e.Position.DistanceTo(position) <= radius).
                 OrderBy(Function(e) e.Position.DistanceTo(position)).FirstOrDefault()
         End Function
