@@ -1,9 +1,11 @@
 Imports System.Globalization
 
 Public Class KillFrenzyTests
-    Private Shared Function Distance(ByVal statusLine As String) As Double
-        Dim m As Match = Regex.Match(statusLine, "at \((-?[\d.]+), (-?[\d.]+), ")
-        Return Math.Sqrt(Double.Parse(m.Groups(1).Value, CultureInfo.InvariantCulture) ^ 2 + Double.Parse(m.Groups(2).Value, CultureInfo.InvariantCulture) ^ 2)
+    Private Shared Function Distance(ByVal statusLine As String, Optional ByVal fromLine As String = "at (0, 0, ") As Double
+        Dim a As Match = Regex.Match(statusLine, "at \((-?[\d.]+), (-?[\d.]+), ")
+        Dim b As Match = Regex.Match(fromLine, "at \((-?[\d.]+), (-?[\d.]+), ")
+        Return Math.Sqrt((Double.Parse(a.Groups(1).Value, CultureInfo.InvariantCulture) - Double.Parse(b.Groups(1).Value, CultureInfo.InvariantCulture)) ^ 2 +
+                         (Double.Parse(a.Groups(2).Value, CultureInfo.InvariantCulture) - Double.Parse(b.Groups(2).Value, CultureInfo.InvariantCulture)) ^ 2)
     End Function
 
     Private Shared ReadOnly StartPedFrenzy As String = "key M" & vbLf & "goto pickup" & vbLf & "wait 3000"
@@ -28,7 +30,7 @@ Public Class KillFrenzyTests
         Assert.Contains("weapon AssaultRifle_AK47 ammo 100000 switching False", status)
         Dim mission As Match = Regex.Match(status, "STATUS: (ped#\d+) .* mission .*RunTo")
         Assert.Single(Regex.Matches(status, " mission "))
-        Assert.InRange(Distance(mission.Value), 29.9, 40.1)
+        Assert.InRange(Distance(mission.Value, Regex.Match(status, "STATUS: player .*").Value), 29.9, 30.1)
         Assert.Contains("blip on " & mission.Groups(1).Value & " icon Terrorism_Howitzer_Cannon color White", status)
         Dim screen As String = After(output, "screen", 2)
         Assert.Contains("""PEDS HARMED IN AREA: 0""", screen)

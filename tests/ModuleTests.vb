@@ -216,6 +216,7 @@ Public Class ModuleTests
     Public Sub GetFrenzyInfoGivesTheTimeSinceEachEvent()
         Dim game As New Host
         game.Execute("spawn ped")
+        Threading.Thread.Sleep(10)
         game.Execute("shoot")
         Dim sinceStart As Integer = GetFrenzyInfo(FrenzyInfo.LastArrest)
         For Each info As FrenzyInfo In [Enum].GetValues(GetType(FrenzyInfo))
@@ -268,6 +269,7 @@ Public Class KillFrenzyCallsTests
         Assert.Contains("blip on " & ped & " icon Terrorism_Howitzer_Cannon color White", Host.Status())
         Dim game As New Host
         game.Execute("spawn ped")
+        Threading.Thread.Sleep(10)
         game.Execute("shoot")
         Assert.InRange(frenzy.GetFrenzyInfo(2), 0, frenzy.GetFrenzyInfo(0) - 1)
         Assert.InRange(frenzy.GetFrenzyInfo(1), frenzy.GetFrenzyInfo(2), Integer.MaxValue)
