@@ -1,9 +1,10 @@
 Imports System.Globalization
 
 Public Class KillFrenzyTests
-    Private Shared Function Distance(ByVal statusLine As String, Optional ByVal fromLine As String = "at (0, 0, ") As Double
+    ''' <summary>How far a status line's thing stands from the player of the same status, in the XY plane.</summary>
+    Private Shared Function Distance(ByVal statusLine As String, ByVal status As String) As Double
         Dim a As Match = Regex.Match(statusLine, "at \((-?[\d.]+), (-?[\d.]+), ")
-        Dim b As Match = Regex.Match(fromLine, "at \((-?[\d.]+), (-?[\d.]+), ")
+        Dim b As Match = Regex.Match(Regex.Match(status, "STATUS: player .*").Value, "at \((-?[\d.]+), (-?[\d.]+), ")
         Return Math.Sqrt((Double.Parse(a.Groups(1).Value, CultureInfo.InvariantCulture) - Double.Parse(b.Groups(1).Value, CultureInfo.InvariantCulture)) ^ 2 +
                          (Double.Parse(a.Groups(2).Value, CultureInfo.InvariantCulture) - Double.Parse(b.Groups(2).Value, CultureInfo.InvariantCulture)) ^ 2)
     End Function
@@ -15,7 +16,7 @@ Public Class KillFrenzyTests
         Dim status As String = After(Play("key M", "status"), "status")
         Dim pickup As Match = Regex.Match(status, "STATUS: (pickup#\d+) cscakebox at .* collectable-by-car")
         Assert.True(pickup.Success, status)
-        Assert.InRange(Distance(pickup.Value), 0, 10.01)
+        Assert.InRange(Distance(pickup.Value, status), 0, 10.01)
         Assert.Contains("blip on " & pickup.Groups(1).Value & " icon Fire_Fire color DarkOrchid", status)
     End Sub
 
@@ -30,7 +31,7 @@ Public Class KillFrenzyTests
         Assert.Contains("weapon AssaultRifle_AK47 ammo 100000 switching False", status)
         Dim mission As Match = Regex.Match(status, "STATUS: (ped#\d+) .* mission .*RunTo")
         Assert.Single(Regex.Matches(status, " mission "))
-        Assert.InRange(Distance(mission.Value, Regex.Match(status, "STATUS: player .*").Value), 29.9, 30.1)
+        Assert.InRange(Distance(mission.Value, status), 29.9, 30.1)
         Assert.Contains("blip on " & mission.Groups(1).Value & " icon Terrorism_Howitzer_Cannon color White", status)
         Dim screen As String = After(output, "screen", 2)
         Assert.Contains("""PEDS HARMED IN AREA: 0""", screen)
@@ -73,7 +74,7 @@ Public Class KillFrenzyTests
         Dim output As String = Play("key RControlKey+M", "wait 2500", "status", "enter", "wait 3000", "status",
                                     Repeat("spawn ped", 10), Repeat("runover", 10), "wait 1000", "screen", "wait 2000", "status")
         Dim car As Match = Regex.Match(After(output, "status"), "STATUS: (vehicle#\d+) INFERNUS at .*")
-        Assert.InRange(Distance(car.Value), 4.99, 5.01)
+        Assert.InRange(Distance(car.Value, After(output, "status")), 4.99, 5.01)
         Dim inside As String = After(output, "status", 2)
         Assert.Contains(car.Groups(1).Value & " INFERNUS at", inside)
         Assert.Contains("doors LockedForPlayer", inside)

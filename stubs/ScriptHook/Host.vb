@@ -122,7 +122,7 @@ Namespace GTA
                         End If
                         Console.WriteLine("SPAWNED: " & thing.Describe())
                     Case "enter"
-                        Dim car As Vehicle = World.Closest(Of Vehicle)(player.Position, Single.MaxValue, Function(v) True)
+                        Dim car As Vehicle = World.GetClosestVehicle(player.Position, Single.MaxValue)
                         If car Is Nothing Then Throw New InvalidOperationException("no car")
                         player.Seat(car)
                     Case "exit"
