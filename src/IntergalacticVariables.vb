@@ -291,7 +291,7 @@ Public Module IntergalacticVariables
                 If cop <> Nothing Then
                     If cop.Skin.Model = "F_Y_Platin_03" Then
                         iChar.Metadata.SeenCops += 1 'lets ave some fun
-                        I_CHARACTER_ACTIONS = CByte(iChar.Metadata.SeenCops & "101" & True)
+                        I_CHARACTER_ACTIONS = CInt(iChar.Metadata.SeenCops & "101" & 1)
                     End If
                 End If
                 cop = Nothing
@@ -471,7 +471,7 @@ Public Module IntergalacticVariables
     End Sub
 
     ''' <summary>
-    ''' The speech name is the VocabularyLines member name via ToString, e.g. "Chased", so renaming
+    ''' The speech name is the VocabularyLines member name via ToString, e.g. "Arrested", so renaming
     ''' a member changes the line requested from the game.
     ''' </summary>
     Public Sub I_PED_TALK_SCENARIO(ByVal pIndex As Integer, ByVal iScenario As Integer)
@@ -480,7 +480,7 @@ Public Module IntergalacticVariables
 
         Select Case iScenario
             Case 0 'arrested
-                iToSay = VocabularyLines.Chased.ToString
+                iToSay = VocabularyLines.Arrested.ToString
             Case 1
 
             Case 2
@@ -1076,7 +1076,7 @@ Public Module IntergalacticVariables
             Return Nothing
         End Function
         ''' <summary>
-        ''' Deletes the ped and empties Holding, and always returns True.
+        ''' Deletes the ped, clears Loaded and empties Holding, and always returns True.
         ''' </summary>
         Public Function Destroy(Optional ByVal RemoveSmooth As Boolean = False) As Boolean
             Destroy = True
@@ -1089,6 +1089,7 @@ Public Module IntergalacticVariables
                     PedHandler.NoLongerNeeded()
                     PedHandler.Delete()
                 End If
+                Loaded = False
                 Holding.Clear()
             End If
             Return True
@@ -1544,7 +1545,12 @@ Public Module IntergalacticVariables
             Select Case iType
                 Case 0
 
+                    ' Waits for the stream a little at a time, and gives up after five seconds.
+                    Dim iWaited As Integer = 0
                     While Native.Function.Call(Of Integer)("PRELOAD_STREAM", iSound) <> 1
+                        If iWaited >= 5000 Then Exit Sub
+                        Game.WaitInCurrentScript(10)
+                        iWaited += 10
                     End While
 
                     Dim iPackage As GTA.Object = World.CreateObject("cj_coke_pack", Game.LocalPlayer.Character.Position)

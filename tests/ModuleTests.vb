@@ -25,6 +25,8 @@ Public Class ModuleTests
         Assert.Equal(-1, AddMissionCharacter(Nothing, "Nobody", ""))
         Assert.Contains("blip on " & MISSION_PEDS_NEW(first).PedHandler.ToString() & " icon Standard_Green_Question_Mark color White", Host.Status())
         Assert.True(I_IS_VALID_MISSION_CHARACTER(first))
+        Assert.True(MISSION_PEDS_NEW(first + 1).Destroy())
+        Assert.False(I_IS_VALID_MISSION_CHARACTER(first + 1))
         Assert.False(I_IS_VALID_MISSION_CHARACTER(-1))
         Assert.False(I_IS_VALID_MISSION_CHARACTER(MISSION_PEDS_NEW.Count))
         MISSION_PEDS_NEW(first).Loaded = False
@@ -123,6 +125,8 @@ Public Class ModuleTests
         Assert.EndsWith("Say GENERIC_HI", Orders(a))
         Assert.Equal(0, I_CHARACTER_ACTIONS(a, CharacterActions.SET_CLEAR_AREA_OF_CARS, 100, 100, 0, 5))
         Assert.False(Script.Exists(empty))
+        Dim cop As Integer = AddMissionCharacter(World.CreatePed("F_Y_Platin_03", New Vector3(-300, 0, 0)), "Cop", "Test")
+        Assert.Equal(11011, I_CHARACTER_ACTIONS(cop, CharacterActions.RESET_ANY_COPS_IN_PLACE))
     End Sub
 
     <Fact>
@@ -166,9 +170,9 @@ Public Class ModuleTests
         Assert.False(Script.Exists(parked))
         Assert.True(Script.Exists(MISSION_VEHICLES_NEW(chaser).CarHandler))
         I_PED_TALK_SCENARIO(a, 0)
-        Assert.EndsWith("Say Chased", Line(driver))
+        Assert.EndsWith("Say Arrested", Line(driver))
         I_PED_TALK_SCENARIO(a, 1)
-        Assert.EndsWith("Say Chased", Line(driver))
+        Assert.EndsWith("Say Arrested", Line(driver))
     End Sub
 
     <Fact>
@@ -205,6 +209,7 @@ Public Class ModuleTests
         Dim before As Integer = Host.Status().Split(ChrW(10)).Count(Function(l) l.Contains("playing RADIO_EXTRATRACKS_NOFRAID"))
         PlaySoundFromPed(World.CreatePed(New Vector3))
         Assert.Equal(before + 1, Host.Status().Split(ChrW(10)).Count(Function(l) l.Contains("cj_coke_pack at (0.00, 0.00, 0.00) scale 1 playing RADIO_EXTRATRACKS_NOFRAID")))
+        Assert.True(Threading.Tasks.Task.Run(Sub() PlaySoundFromPed(World.CreatePed(New Vector3), "")).Wait(10000))
         PlaySoundFromPed(World.CreatePed(New Vector3), "", 1)
         Assert.Contains(" sounds 0 ", Host.Status())
         I_mp3Player = New WMPLib.WindowsMediaPlayer

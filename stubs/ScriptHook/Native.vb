@@ -77,7 +77,9 @@ Namespace GTA.Native
                     Dim driving As Boolean = driver IsNot Nothing AndAlso (driver.LastOrder.StartsWith("DriveTo") OrElse driver.LastOrder.StartsWith("TASK_CAR"))
                     Return If(driving, 0, 1)
                 Case "PRELOAD_STREAM"
-                    ' The first call starts loading the stream; it is loaded from the next call on.
+                    ' The first call starts loading the stream; it is loaded from the next call on. A
+                    ' stream with no name never loads.
+                    If CStr(args(0)) = "" Then Return 0
                     Return If(World.Streams.Add(CStr(args(0))), 0, 1)
                 Case "PLAY_STREAM_FROM_OBJECT"
                     Dim thing As [Object] = DirectCast(args(0), [Object])

@@ -134,6 +134,7 @@ Namespace GTA
         Private ResumeAt As Date
         Private NextTick As Date
         Private LastError As String
+        <ThreadStatic> Friend Shared Running As Script
 
         Public Sub New()
             Resources = New ScriptResources(Me)
@@ -212,6 +213,7 @@ Namespace GTA
         End Sub
 
         Private Sub RunFiber()
+            Running = Me
             Do
                 ToScript.Wait()
                 Try

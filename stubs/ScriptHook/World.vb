@@ -129,5 +129,10 @@ Namespace GTA
         Public Shared Sub DisplayText(ByVal text As String, Optional ByVal duration As Integer = 2000)
             Console.WriteLine("TEXT: " & text)
         End Sub
+
+        ''' <summary>Waits in the script whose thread calls; on any other thread (a test's) it sleeps.</summary>
+        Public Shared Sub WaitInCurrentScript(ByVal ms As Integer)
+            If Script.Running Is Nothing Then Threading.Thread.Sleep(ms) Else Script.Running.Wait(ms)
+        End Sub
     End Class
 End Namespace
