@@ -69,6 +69,7 @@ Public Class KillFrenzy
         ' Snapshot of stat 257 taken as each frenzy starts; CheckFrenzy subtracts it, so only hits
         ' made during this frenzy count. For example, 120 at start and 132 now gives 12.
         Me.FrenzyLevel = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 257)
+        PedsKilled = 0
 
         Select Case FrInfo.Message
             Case "0"                                        'Signal each frenzy's start (level + killfrenzytype)
@@ -306,8 +307,8 @@ Public Class KillFrenzy
             Case 0
 
                 Dim PedsInAreaStr As String = ""
-                ' Keeps the highest injured count seen within 500 units. Handler_FrenzyStopped
-                ' shows it as the number of killed peds.
+                ' Keeps this frenzy's highest injured count seen within 500 units.
+                ' Handler_FrenzyStopped shows it as the number of killed peds.
                 PedsInAreaStr = GTA.Native.Function.Call(Of Integer)("GET_NUMBER_OF_INJURED_PEDS_IN_RANGE", Player.Character.Position.X, Player.Character.Position.Y, Player.Character.Position.Z, 500.0F, 1)
                 If PedsInAreaStr > PedsKilled Then
                     PedsKilled = PedsInAreaStr
@@ -374,6 +375,7 @@ Public Class KillFrenzy
                     XVEHICLE.Health = 0
                     XVEHICLE.DoorLock = DoorLock.LockedExternally
                     Player.Character.Task.LeaveVehicle(XVEHICLE, False)
+                    Player.Character.CanSwitchWeapons = True
                     FrenzyWatch.Stop()
                     XVEHICLE.NoLongerNeeded()
 
@@ -391,6 +393,7 @@ Public Class KillFrenzy
                         Player.WantedLevel = 0
 
                         Player.Character.WantedByPolice = False
+                        Player.Character.CanSwitchWeapons = True
 
 
                         ' The car is left at low health instead of wrecked, because the player is
@@ -490,7 +493,7 @@ Public Class KillFrenzy
             ' filled, the text branch below is used instead.
             e.Graphics.DrawSprite(SpriteBlank, New RectangleF((Game.Resolution.Width / 2) - 144.5, Game.Resolution.Height / 2 - 44, 295, 38), Color.DarkOliveGreen)
 
-            WeaponLoop = WeaponLoop - -20
+            WeaponLoop = WeaponLoop - 20
         ElseIf FTimerStarted And (FrenzyMsg <> "") And (WeaponLoop > 0) Then
 
             ' The 420-wide box is centred horizontally and placed 90 px above the bottom edge of

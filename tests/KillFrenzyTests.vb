@@ -81,7 +81,7 @@ Public Class KillFrenzyTests
         Assert.Contains("weapon Unarmed ammo 0 switching False windscreen False", inside)
         Assert.Contains("""YOU FINISHED VEHICLE FRENZY LEVEL 1. YOU EARNED $5000!!!""", After(output, "screen"))
         Dim final As String = After(output, "status", 3)
-        Assert.Contains("money 5000 ", final)
+        Assert.Contains("money 5000 weapon Unarmed ammo 0 switching True", final)
         Assert.DoesNotContain(" in vehicle#", final)
         Assert.DoesNotContain("STATUS: " & car.Groups(1).Value, final)
     End Sub
@@ -107,6 +107,7 @@ Public Class FailedVehicleFrenzyTests
         Dim wrecked As String = After(output, "status")
         Assert.Matches("vehicle#\d+ INFERNUS .* not-needed health 0 doors LockedExternally", wrecked)
         Assert.DoesNotContain(" in vehicle#", wrecked)
+        Assert.Contains("switching True", wrecked)
         Assert.DoesNotContain("INFERNUS", After(output, "status", 2))
     End Sub
 End Class
