@@ -125,13 +125,16 @@ Public Class MouseControl
                 tilt.Y = 20
                 tilt.Z = 0.4
 
+                If ms_ <> Nothing Then
+                    ms_.Delete()
+                End If
                 ms_ = World.CreateObject("cj_coke_pack", Player.Character.Position)
 
                 If Exists(ms_) Then
 
 
                     Game.DisplayText("OBJECT CREATED")
-                    [Function].Call("SET_OBJECT_SCALE", ms_, 30)
+                    [Function].Call("SET_OBJECT_SCALE", ms_, 30.0F)
 
 
                     dl_.Position = ms_.Position
@@ -148,6 +151,7 @@ Public Class MouseControl
                 dl_.Disable()
                 If ped <> Nothing Then
                     ped.Delete()
+                    ped = Nothing
                 End If
             Case Keys.Up
                 ' dist_ has no bound; below zero the marker falls behind the ped.

@@ -52,7 +52,8 @@ Namespace GTA.Native
                 Case "BLOCK_PED_WEAPON_SWITCHING"
                     DirectCast(args(0), Ped).CanSwitchWeapons = False
                 Case "SET_OBJECT_SCALE"
-                    DirectCast(args(0), [Object]).Scale = Num(args(1))
+                    ' The game reads the scale as a float: an Integer's bits are read as they stand.
+                    DirectCast(args(0), [Object]).Scale = If(TypeOf args(1) Is Integer, BitConverter.ToSingle(BitConverter.GetBytes(CInt(args(1))), 0), Num(args(1)))
                 Case "BLOCK_PEEKING_IN_COVER"
                     DirectCast(args(0), Ped).PeekingBlocked = CBool(args(1))
                 Case "MARK_CAR_AS_CONVOY_CAR"
