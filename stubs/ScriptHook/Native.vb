@@ -22,7 +22,9 @@ Namespace GTA.Native
             Return CType(Convert.ChangeType(Run(name, args), GetType(T)), T)
         End Function
 
+        ''' <summary>A float argument: the game reads an Integer's bits as they stand.</summary>
         Private Shared Function Num(ByVal value As Object) As Single
+            If TypeOf value Is Integer Then Return BitConverter.ToSingle(BitConverter.GetBytes(CInt(value)), 0)
             Return Convert.ToSingle(value)
         End Function
 
@@ -52,8 +54,7 @@ Namespace GTA.Native
                 Case "BLOCK_PED_WEAPON_SWITCHING"
                     DirectCast(args(0), Ped).CanSwitchWeapons = False
                 Case "SET_OBJECT_SCALE"
-                    ' The game reads the scale as a float: an Integer's bits are read as they stand.
-                    DirectCast(args(0), [Object]).Scale = If(TypeOf args(1) Is Integer, BitConverter.ToSingle(BitConverter.GetBytes(CInt(args(1))), 0), Num(args(1)))
+                    DirectCast(args(0), [Object]).Scale = Num(args(1))
                 Case "BLOCK_PEEKING_IN_COVER"
                     DirectCast(args(0), Ped).PeekingBlocked = CBool(args(1))
                 Case "MARK_CAR_AS_CONVOY_CAR"
