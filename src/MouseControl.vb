@@ -9,31 +9,29 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class MouseControl
     Inherits Script
-    Dim obj_ As Blip
-    Dim ms_ As GTA.Object
-    Dim dl_ As Light = New Light
-    Dim dist_ As Single = 5
-    Dim dist__ As Single = 0
+    Dim package As GTA.Object
+    Dim marker As Light = New Light
+    Dim distance As Single = 5
     Dim ped As Ped
 
     Private Sub Script_Tick() Handles MyBase.Tick
 
-        Dim pos_ As Vector3
+        Dim packagePosition As Vector3
         Dim rotation As Vector3
 
         ' Keeps the prop 3.7 units above the ground under it and frozen, so it trails the ped
         ' without falling.
-        If Exists(ms_) And Exists(ped) Then
-            pos_ = ped.Position
-            pos_.Z = World.GetGroundZ(ms_.Position) + 3.7
-            ms_.Position = pos_
+        If Exists(package) And Exists(ped) Then
+            packagePosition = ped.Position
+            packagePosition.Z = World.GetGroundZ(package.Position) + 3.7
+            package.Position = packagePosition
 
             ' rotation is never assigned, so on foot the prop's rotation is reset to zero each
             ' tick.
-            If Not ped.isInVehicle Then ms_.Rotation = rotation
-            ms_.FreezePosition = True
+            If Not ped.isInVehicle Then package.Rotation = rotation
+            package.FreezePosition = True
 
-            pos_ = New Vector3
+            packagePosition = New Vector3
             rotation = New Vector3
         End If
 
@@ -48,36 +46,36 @@ Public Class MouseControl
 
         Else
 
-            If dl_.Enabled And ped <> Nothing Then
-                Dim pos As Vector3
+            If marker.Enabled And ped <> Nothing Then
+                Dim offset As Vector3
 
-                ' The marker sits dist_ units along the ped's local Y axis; in a vehicle it is
+                ' The marker sits distance units along the ped's local Y axis; in a vehicle it is
                 ' measured from the prop, 3 units lower.
-                pos.Y = dist_
+                offset.Y = distance
 
-                ms_.Visible = False
+                package.Visible = False
                 If Not ped.isInVehicle Then
-                    dl_.Position = ped.GetOffsetPosition(pos)
+                    marker.Position = ped.GetOffsetPosition(offset)
                 Else
-                    pos.Z = -3
-                    dl_.Position = ms_.GetOffsetPosition(pos)
+                    offset.Z = -3
+                    marker.Position = package.GetOffsetPosition(offset)
                 End If
-                pos = Nothing
+                offset = Nothing
                 ' Orders are reissued every tick while NumPad8 is held: right Shift runs instead
                 ' of walking, right Ctrl drives at 100 instead of 10.
                 If ped <> Nothing And isKeyPressed(Keys.NumPad8) Then
                     If Not ped.isInVehicle Then
                         If isKeyPressed(Keys.RShiftKey) Then
-                            ped.Task.RunTo(dl_.Position, True)
+                            ped.Task.RunTo(marker.Position, True)
                         ElseIf Not isKeyPressed(Keys.RShiftKey) Then
-                            ped.Task.GoTo(dl_.Position, True)
+                            ped.Task.GoTo(marker.Position, True)
                         End If
                     Else
 
                         If isKeyPressed(Keys.RControlKey) Then
-                            ped.Task.DriveTo(dl_.Position, 100, False)
+                            ped.Task.DriveTo(marker.Position, 100, False)
                         Else
-                            ped.Task.DriveTo(dl_.Position, 10, False)
+                            ped.Task.DriveTo(marker.Position, 10, False)
                         End If
                     End If
                 End If
@@ -100,7 +98,7 @@ Public Class MouseControl
                 ' Only one helper ped exists at a time.
                 ped = World.CreatePed(Player.Character.Position)
                 If ped <> Nothing Then
-                    ped.Task.GoTo(dl_.Position)
+                    ped.Task.GoTo(marker.Position)
                 End If
             Case Keys.D0
                 If ped <> Nothing Then
@@ -116,48 +114,41 @@ Public Class MouseControl
 
             Case Keys.Back
                 If ped <> Nothing Then
-                    ped.Task.GoTo(dl_.Position, True)
+                    ped.Task.GoTo(marker.Position, True)
                 End If
             Case Keys.Left
 
-                Dim handle As New Pointer(GetType(Blip))
-                Dim tilt As New Vector3
-                tilt.Y = 20
-                tilt.Z = 0.4
-
-                If ms_ <> Nothing Then
-                    ms_.Delete()
+                If package <> Nothing Then
+                    package.Delete()
                 End If
-                ms_ = World.CreateObject("cj_coke_pack", Player.Character.Position)
+                package = World.CreateObject("cj_coke_pack", Player.Character.Position)
 
-                If Exists(ms_) Then
+                If Exists(package) Then
 
 
                     Game.DisplayText("OBJECT CREATED")
-                    [Function].Call("SET_OBJECT_SCALE", ms_, 30.0F)
+                    [Function].Call("SET_OBJECT_SCALE", package, 30.0F)
 
 
-                    dl_.Position = ms_.Position
+                    marker.Position = package.Position
 
-                    dl_.Enabled = True
-                    dl_.Color = Drawing.Color.Crimson
+                    marker.Enabled = True
+                    marker.Color = Drawing.Color.Crimson
                 End If
-
-                handle = Nothing
 
 
             Case Keys.Right
                 ' With the light disabled, Tick stops moving the marker and issuing orders.
-                dl_.Disable()
+                marker.Disable()
                 If ped <> Nothing Then
                     ped.Delete()
                     ped = Nothing
                 End If
             Case Keys.Up
-                ' dist_ has no bound; below zero the marker falls behind the ped.
-                dist_ += 2
+                ' distance has no bound; below zero the marker falls behind the ped.
+                distance += 2
             Case Keys.Down
-                dist_ -= 2
+                distance -= 2
 
         End Select
 
