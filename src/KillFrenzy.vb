@@ -8,17 +8,17 @@ Public Class KillFrenzy
 
 #Region "Variables"
 
-    Dim SpriteBlank As Texture = Resources.GetTexture("killfrenzy.png")
+    Dim BannerSprite As Texture = Resources.GetTexture("killfrenzy.png")
     Dim PedsKilled As Integer = 0
     Dim Frenzies As Integer = 0
     Dim FTimerCreated As Boolean = False
     Dim mission_chars As New System.Collections.ObjectModel.Collection(Of IntergalacticVariables.MissionCharactersCollection)
     Dim Initiated As Boolean = False
     Dim FrenzySeconds As Integer = 60
-    Dim WeaponLoop As Integer = 2000
+    Dim DisplayTimer As Integer = 2000
     Dim FTimerStarted As Boolean = False
     Dim FrenzyTimer As Single = 60
-    Dim Timer_UnBlock_Weaps As Boolean = False
+    Dim ShowCountdown As Boolean = False
     Dim Level1Kills As Integer = 10
     Dim Level2Kills As Integer = 15
     Dim Level3Kills As Integer = 30
@@ -32,10 +32,10 @@ Public Class KillFrenzy
     Dim RewardCount As Integer = 0
     Dim FrenzyPaused As Boolean = False
     Dim LastPickup As Pickup
-    Dim FrenzyLevel As Integer = 0 'Level 1 2 3 4 5
-    Dim PedsCatch As Integer = 0
-    Dim VehicleCatch As Integer = 0
-    Dim XVEHICLE As Vehicle
+    Dim PedsHarmedAtStart As Integer = 0
+    Dim BestKills As Integer = 0
+    Dim RunDownAtStart As Integer = 0
+    Dim FrenzyCar As Vehicle
     Dim CompletedLevel As Integer = 1
     Dim VehicleKillFrenzy As Integer = 0
     Dim ShowTick As Boolean = False
@@ -54,7 +54,7 @@ Public Class KillFrenzy
     Public Sub New()
 
         Frenzies = New Integer
-        Me.FrenzyLevel = 0
+        Me.PedsHarmedAtStart = 0
 
     End Sub 'New
 #Region "Script Directory"
@@ -68,17 +68,17 @@ Public Class KillFrenzy
 
         ' Snapshot of stat 257 taken as each frenzy starts; CheckFrenzy subtracts it, so only hits
         ' made during this frenzy count. For example, 120 at start and 132 now gives 12.
-        Me.FrenzyLevel = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 257)
+        Me.PedsHarmedAtStart = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 257)
         PedsKilled = 0
 
         Select Case FrInfo.Message
             Case "0"                                        'Signal each frenzy's start (level + killfrenzytype)
                 IntergalacticVariables.FrenzyEnabled = True
-                Game.DisplayText("Frenzy Enabled Event " & FrenzyLevel)
+                Game.DisplayText("Frenzy Enabled Event " & PedsHarmedAtStart)
                 StartFrenzy(0)
             Case "1"
                 IntergalacticVariables.FrenzyEnabled = True
-                Game.DisplayText("Frenzy Enabled Event " & FrenzyLevel)
+                Game.DisplayText("Frenzy Enabled Event " & PedsHarmedAtStart)
                 StartFrenzy(1)
         End Select
 
@@ -87,21 +87,21 @@ Public Class KillFrenzy
     Sub Handler_FrenzyStopped(ByVal FrInfo As FrenzyArgs) Handles Me.FrenzysStopped
         IntergalacticVariables.FrenzyEnabled = False
         FTimerStarted = False
-        WeaponLoop = 0
-        Dim CurrentNoOfLevel As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 459)
-        Dim MaxLevel As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 454)
+        DisplayTimer = 0
+        Dim AttemptedFrenzies As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 459)
+        Dim MaxKills As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 454)
 
         CleanupMissionChars()
         ' Clearing this stops iTimer from raising FrenzysStopped again and lets WatchVehicle start
         ' a new vehicle frenzy.
         FTimerCreated = False
 
-        Game.DisplayText("KILLED PEDS:" & PedsKilled & "  ATTEMPED FRENZIES: " & CurrentNoOfLevel & "  MAX KILLS: " & MaxLevel, 6000)
+        Game.DisplayText("KILLED PEDS:" & PedsKilled & "  ATTEMPED FRENZIES: " & AttemptedFrenzies & "  MAX KILLS: " & MaxKills, 6000)
 
         ' The banner timer is reset to its default after the summary, ready for the next frenzy.
-        WeaponLoop = 2000
+        DisplayTimer = 2000
         FTimerStarted = False
-        Timer_UnBlock_Weaps = False
+        ShowCountdown = False
     End Sub
 
     Sub Handler_FrenzyGoing(ByVal FrInfo As FrenzyArgs) Handles Me.FrenzyGoing
@@ -152,15 +152,15 @@ Public Class KillFrenzy
                         ' Right Ctrl+M switches the car on and off. The car is only counted once
                         ' it still exists after the 2 s wait, and the frenzy starts when the
                         ' player gets in.
-                        XVEHICLE = World.CreateVehicle("INFERNUS", Player.Character.Position.Around(5))
+                        FrenzyCar = World.CreateVehicle("INFERNUS", Player.Character.Position.Around(5))
                         Wait(2000)
-                        If XVEHICLE <> Nothing Then
+                        If FrenzyCar <> Nothing Then
 
                             IntergalacticVariables.FrenzyStarted = True
                         End If
                     Else
                         IntergalacticVariables.FrenzyStarted = False
-                        If XVEHICLE <> Nothing Then XVEHICLE.Delete()
+                        If FrenzyCar <> Nothing Then FrenzyCar.Delete()
 
                     End If
             End Select
@@ -171,13 +171,13 @@ Public Class KillFrenzy
 
                     ' Plain M places the pickup within 10 m at ground level. It can also be
                     ' collected from a car.
-                    XPickup = Pickup.CreatePickup(World.GetGroundPosition(Player.Character.Position.Around(10)), "cscakebox", PickupType.Pickup)
-                    If Exists(XPickup) Then
-                        XPickup.CollectableByCar = True
-                        Dim XBlilp As Blip = XPickup.AttachBlip()
-                        XBlilp.SetColorRGB(Color.DarkOrchid)
-                        XBlilp.Icon = BlipIcon.Fire_Fire
-                        XBlilp = Nothing
+                    FrenzyPickup = Pickup.CreatePickup(World.GetGroundPosition(Player.Character.Position.Around(10)), "cscakebox", PickupType.Pickup)
+                    If Exists(FrenzyPickup) Then
+                        FrenzyPickup.CollectableByCar = True
+                        Dim PickupBlip As Blip = FrenzyPickup.AttachBlip()
+                        PickupBlip.SetColorRGB(Color.DarkOrchid)
+                        PickupBlip.Icon = BlipIcon.Fire_Fire
+                        PickupBlip = Nothing
                     End If
                 ' Restarts the countdown from full time without changing the kill count.
                 Case Keys.T
@@ -189,7 +189,7 @@ Public Class KillFrenzy
         End If
 
     End Sub
-    Dim XPickup As Pickup
+    Dim FrenzyPickup As Pickup
     Public Sub fTimer_Handle() Handles fTimer.Tick
 
     End Sub
@@ -206,18 +206,18 @@ Public Class KillFrenzy
                 If IntergalacticVariables.FrenzyEnabled = False Then Exit Sub
                 ' Stat 459 is raised by one each time a frenzy starts. Handler_FrenzyStopped shows
                 ' it as the number of attempted frenzies.
-                Dim CurrentNoOfLevel As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 459)
-                PedsCatch = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 454)
-                VehicleCatch = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 262)
+                Dim AttemptedFrenzies As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 459)
+                BestKills = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 454)
+                RunDownAtStart = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 262)
 
-                GTA.Native.Function.Call("SET_INT_STAT", 459, CurrentNoOfLevel + 1)
+                GTA.Native.Function.Call("SET_INT_STAT", 459, AttemptedFrenzies + 1)
                 'Allow 1 minute 
-                Dim NoOfPeds As Integer
-                NoOfPeds = 0
+                Dim Waits As Integer
+                Waits = 0
                 FTimerStarted = True
-                WeaponLoop = 20000
-                FrenzyTimer = 60
-                Timer_UnBlock_Weaps = True
+                DisplayTimer = 20000
+                FrenzyTimer = FrenzySeconds
+                ShowCountdown = True
                 FrenzyWatch.Reset()
 
                 FrenzyWatch.Start()
@@ -234,14 +234,14 @@ Public Class KillFrenzy
                     Game.DisplayText("ERROR LOADING KILL FRENZY WAV SOURCE", 1000)
                 End Try
 
-                NoOfPeds = 0
+                Waits = 0
                 ' Five waits of 500 ms, about 2.5 s, before FrenzyGoing fires. The stopwatch is
                 ' already running, so this lead-in counts against the 60 seconds.
                 Do
                     Wait(500)
-                    NoOfPeds += 1
-                Loop While NoOfPeds <= 4
-                NoOfPeds = 0
+                    Waits += 1
+                Loop While Waits <= 4
+                Waits = 0
                 FTimerCreated = True
                 Dim FrInfo As New FrenzyArgs("0", 0)
                 RaiseEvent FrenzyGoing(FrInfo)
@@ -256,18 +256,18 @@ Public Class KillFrenzy
                 MKillFrenzyBack = True
                 If IntergalacticVariables.FrenzyEnabled = False Then Exit Sub
 
-                Dim CurrentNoOfLevel As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 459)
-                PedsCatch = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 454)
-                VehicleCatch = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 262)
+                Dim AttemptedFrenzies As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 459)
+                BestKills = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 454)
+                RunDownAtStart = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 262)
 
-                GTA.Native.Function.Call("SET_INT_STAT", 459, CurrentNoOfLevel + 1)
+                GTA.Native.Function.Call("SET_INT_STAT", 459, AttemptedFrenzies + 1)
                 'Allow 1 minute 
-                Dim NoOfPeds As Integer
-                NoOfPeds = 0
+                Dim Waits As Integer
+                Waits = 0
                 FTimerStarted = True
-                WeaponLoop = 20000
-                FrenzyTimer = 60
-                Timer_UnBlock_Weaps = True
+                DisplayTimer = 20000
+                FrenzyTimer = FrenzySeconds
+                ShowCountdown = True
                 FrenzyWatch.Reset()
 
                 FrenzyWatch.Start()
@@ -282,12 +282,12 @@ Public Class KillFrenzy
                     Game.DisplayText("ERROR LOADING KILL FRENZY WAV SOURCE", 1000)
                 End Try
 
-                NoOfPeds = 0
+                Waits = 0
                 Do
                     Wait(500)
-                    NoOfPeds += 1
-                Loop While NoOfPeds <= 4
-                NoOfPeds = 0
+                    Waits += 1
+                Loop While Waits <= 4
+                Waits = 0
                 FTimerCreated = True
                 Dim FrInfo As New FrenzyArgs("1", 0)
                 RaiseEvent FrenzyGoing(FrInfo)
@@ -306,21 +306,20 @@ Public Class KillFrenzy
         Select Case KillType
             Case 0
 
-                Dim PedsInAreaStr As String = ""
+                Dim InjuredPeds As Integer
                 ' Keeps this frenzy's highest injured count seen within 500 units.
                 ' Handler_FrenzyStopped shows it as the number of killed peds.
-                PedsInAreaStr = GTA.Native.Function.Call(Of Integer)("GET_NUMBER_OF_INJURED_PEDS_IN_RANGE", Player.Character.Position.X, Player.Character.Position.Y, Player.Character.Position.Z, 500.0F, 1)
-                If PedsInAreaStr > PedsKilled Then
-                    PedsKilled = PedsInAreaStr
+                InjuredPeds = GTA.Native.Function.Call(Of Integer)("GET_NUMBER_OF_INJURED_PEDS_IN_RANGE", Player.Character.Position.X, Player.Character.Position.Y, Player.Character.Position.Z, 500.0F, 1)
+                If InjuredPeds > PedsKilled Then
+                    PedsKilled = InjuredPeds
                 End If
                 Dim PedsShot As Integer
                 ' Count since the start, not a lifetime total. It clears level iLevel at 10 *
                 ' iLevel: 10 for level 1, 20 for level 2.
-                PedsShot = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 257) - Me.FrenzyLevel
+                PedsShot = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 257) - Me.PedsHarmedAtStart
 
-                Dim TmpStr As String = "PEDS HARMED IN AREA: " & PedsShot
-                FrenzyMsg = TmpStr
-                WeaponLoop = 60000
+                FrenzyMsg = "PEDS HARMED IN AREA: " & PedsShot
+                DisplayTimer = 60000
                 FTimerStarted = True
 
                 ' FrenzyTimer is in seconds, so 60 means the frenzy fails after 60000 ms on
@@ -333,9 +332,9 @@ Public Class KillFrenzy
                 Else
                     If PedsShot >= 10 * iLevel Then
 
-                        ' PedsCatch was read from stat 454 at the start. The best score is only
+                        ' BestKills was read from stat 454 at the start. The best score is only
                         ' written when this run beats it.
-                        If PedsShot > PedsCatch Then
+                        If PedsShot > BestKills Then
                             GTA.Native.Function.Call("SET_INT_STAT", 454, PedsShot)
                         End If
                         ' The next FrenzyGoing call checks against this level, which raises the
@@ -343,13 +342,13 @@ Public Class KillFrenzy
                         CompletedLevel = iLevel + 1
                         ' The payout grows with the level: $1000 at level 1, $2000 at level 2. The
                         ' vehicle frenzy pays five times as much.
-                        Player.Character.Money += 1000 * iLevel
+                        Player.Character.Money += PedReward * iLevel
                         Player.WantedLevel = 0
 
                         Player.Character.WantedByPolice = False
                         Player.Character.CanSwitchWeapons = True
-                        FrenzyMsg = "YOU FINISHED FRENZY LEVEL " & iLevel & ". YOU EARNED $" & 1000 * iLevel & "!!!"
-                        WeaponLoop = 60000
+                        FrenzyMsg = "YOU FINISHED FRENZY LEVEL " & iLevel & ". YOU EARNED $" & PedReward * iLevel & "!!!"
+                        DisplayTimer = 60000
                         FTimerStarted = True
 
                         IntergalacticVariables.FrenzyStarted = False
@@ -361,35 +360,35 @@ Public Class KillFrenzy
 #Region "Vehicle Frenzy"
 
 
-                Dim CurrentVehicleNo As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 262)
+                Dim RunDownNow As Integer = GTA.Native.Function.Call(Of Integer)("GET_INT_STAT", 262)
 
                 ' Measured against the stat 262 value saved in StartFrenzy, so only people run
                 ' down in this frenzy count.
-                Dim PedsDead As Integer = CurrentVehicleNo - VehicleCatch
+                Dim PedsDead As Integer = RunDownNow - RunDownAtStart
                 FrenzyMsg = "PEDS RUN DOWN IN AREA: " & PedsDead
-                WeaponLoop = 60000
+                DisplayTimer = 60000
                 FTimerStarted = True
 
 
                 If (FrenzyWatch.ElapsedMilliseconds >= FrenzyTimer * 1000) Then 'Failed
-                    XVEHICLE.Health = 0
-                    XVEHICLE.DoorLock = DoorLock.LockedExternally
-                    Player.Character.Task.LeaveVehicle(XVEHICLE, False)
+                    FrenzyCar.Health = 0
+                    FrenzyCar.DoorLock = DoorLock.LockedExternally
+                    Player.Character.Task.LeaveVehicle(FrenzyCar, False)
                     Player.Character.CanSwitchWeapons = True
                     FrenzyWatch.Stop()
-                    XVEHICLE.NoLongerNeeded()
+                    FrenzyCar.NoLongerNeeded()
 
                     ' Gives the player time to get out of the locked, wrecked car before it is
                     ' deleted. FrenzyStarted is cleared only after that.
                     Wait(3000)
                     IntergalacticVariables.FrenzyStarted = False
-                    XVEHICLE.Delete()
+                    FrenzyCar.Delete()
 
-                    XVEHICLE = Nothing
+                    FrenzyCar = Nothing
                 Else
 
                     If (PedsDead >= 10 * iLevel) Then
-                        Player.Character.Money += 5000 * iLevel
+                        Player.Character.Money += VehicleReward * iLevel
                         Player.WantedLevel = 0
 
                         Player.Character.WantedByPolice = False
@@ -398,14 +397,14 @@ Public Class KillFrenzy
 
                         ' The car is left at low health instead of wrecked, because the player is
                         ' still inside when LeaveVehicle is issued.
-                        XVEHICLE.Health = 10
-                        XVEHICLE.DoorLock = DoorLock.LockedExternally
-                        XVEHICLE.NoLongerNeeded()
+                        FrenzyCar.Health = 10
+                        FrenzyCar.DoorLock = DoorLock.LockedExternally
+                        FrenzyCar.NoLongerNeeded()
 
-                        Player.Character.Task.LeaveVehicle(XVEHICLE, False)
-                        FrenzyMsg = "YOU FINISHED VEHICLE FRENZY LEVEL " & iLevel & ". YOU EARNED $" & 5000 * iLevel & "!!!"
+                        Player.Character.Task.LeaveVehicle(FrenzyCar, False)
+                        FrenzyMsg = "YOU FINISHED VEHICLE FRENZY LEVEL " & iLevel & ". YOU EARNED $" & VehicleReward * iLevel & "!!!"
 
-                        WeaponLoop = 60000
+                        DisplayTimer = 60000
 
                         FTimerStarted = True
                         CompletedLevel = iLevel + 1
@@ -413,9 +412,9 @@ Public Class KillFrenzy
 
                         ' Gives the player 2 s to leave the car before it is deleted.
                         Wait(2000)
-                        XVEHICLE.Delete()
+                        FrenzyCar.Delete()
 
-                        XVEHICLE = Nothing
+                        FrenzyCar = Nothing
                         IntergalacticVariables.FrenzyStarted = False
                     End If
                 End If
@@ -425,8 +424,8 @@ Public Class KillFrenzy
 
     End Sub
     Private Sub CheckPickup()
-        If XPickup IsNot Nothing Then
-            If GTA.Native.Function.Call(Of Boolean)("HAS_PICKUP_BEEN_COLLECTED", XPickup) Then
+        If FrenzyPickup IsNot Nothing Then
+            If GTA.Native.Function.Call(Of Boolean)("HAS_PICKUP_BEEN_COLLECTED", FrenzyPickup) Then
 
                 Dim FrInfo As New FrenzyArgs("0", Nothing)
 
@@ -435,7 +434,7 @@ Public Class KillFrenzy
                 VehicleKillFrenzy = 0
                 IntergalacticVariables.FrenzyStarted = True
                 RaiseEvent FrenzyCreated(FrInfo)
-                XPickup = Nothing
+                FrenzyPickup = Nothing
             End If
         End If
         'Create an event that frenzy has elasped
@@ -450,8 +449,8 @@ Public Class KillFrenzy
     Sub WatchVehicle()
         'Vehicle Frenzy
         If Player.Character.isInVehicle() And FTimerCreated = False Then
-            If XVEHICLE = Player.Character.CurrentVehicle Then
-                XVEHICLE.DoorLock = DoorLock.LockedForPlayer
+            If FrenzyCar = Player.Character.CurrentVehicle Then
+                FrenzyCar.DoorLock = DoorLock.LockedForPlayer
                 Dim FrInfo As New FrenzyArgs("1", Nothing)
 
                 VehicleKillFrenzy = 1
@@ -487,21 +486,21 @@ Public Class KillFrenzy
         ' label.
         If IntergalacticVariables.FrenzyEnabled = False Then Exit Sub
         Dim TextPos As RectangleF
-        If FTimerStarted And (WeaponLoop > 0) And (FrenzyMsg = "") Then
+        If FTimerStarted And (DisplayTimer > 0) And (FrenzyMsg = "") Then
             e.Graphics.Scaling = FontScaling.FontSize
             ' The banner sprite is drawn only while no message text is set. Once FrenzyMsg is
             ' filled, the text branch below is used instead.
-            e.Graphics.DrawSprite(SpriteBlank, New RectangleF((Game.Resolution.Width / 2) - 144.5, Game.Resolution.Height / 2 - 44, 295, 38), Color.DarkOliveGreen)
+            e.Graphics.DrawSprite(BannerSprite, New RectangleF((Game.Resolution.Width / 2) - 144.5, Game.Resolution.Height / 2 - 44, 295, 38), Color.DarkOliveGreen)
 
-            WeaponLoop = WeaponLoop - 20
-        ElseIf FTimerStarted And (FrenzyMsg <> "") And (WeaponLoop > 0) Then
+            DisplayTimer = DisplayTimer - 20
+        ElseIf FTimerStarted And (FrenzyMsg <> "") And (DisplayTimer > 0) Then
 
             ' The 420-wide box is centred horizontally and placed 90 px above the bottom edge of
             ' the screen.
             TextPos = New RectangleF(Game.Resolution.Width / 2 - (420 / 2), Game.Resolution.Height - 90, 420, 50)
-            ' Takes 20 off each frame. With WeaponLoop at 60000, the message stays up for 3000
+            ' Takes 20 off each frame. With DisplayTimer at 60000, the message stays up for 3000
             ' frames.
-            WeaponLoop = WeaponLoop - 20
+            DisplayTimer = DisplayTimer - 20
 
             FDraw.Effect = FontEffect.Edge
 
@@ -509,7 +508,7 @@ Public Class KillFrenzy
             TextPos = Nothing
         End If
 
-        If Timer_UnBlock_Weaps Then
+        If ShowCountdown Then
 
             Dim TextPos1 As RectangleF
 
@@ -520,7 +519,7 @@ Public Class KillFrenzy
 
             ' Remaining time, shown with two decimals. For example, 15.5 s elapsed shows "44.50".
             ' A negative value can show if a tick has not yet ended the frenzy.
-            e.Graphics.DrawText(FormatNumber(60 - FrenzyWatch.ElapsedMilliseconds / 1000, 2), TextPos1, TextAlignment.Center Or TextAlignment.VerticalCenter, FDraw1)
+            e.Graphics.DrawText(FormatNumber(FrenzyTimer - FrenzyWatch.ElapsedMilliseconds / 1000, 2), TextPos1, TextAlignment.Center Or TextAlignment.VerticalCenter, FDraw1)
             TextPos1 = Nothing
         End If
         If MKillFrenzyBack Then
@@ -589,19 +588,18 @@ Public Class KillFrenzy
     ''' empty model name spawns a random ped.
     ''' </summary>
     Function CreateFrenzyCharacter(ByVal iPos As Vector3, Optional ByVal iModel As String = "", Optional ByVal iVoice As String = "", Optional ByVal iRelationshipGroup As RelationshipGroup = RelationshipGroup.NoRelationship, Optional ByVal iMoney As Integer = 0) As Integer
-        Dim TmpModel As Model = iModel
         CreateFrenzyCharacter = Nothing
         Dim iPed As Ped = Nothing
         If iModel <> "" Then
-            iPed = World.CreatePed(TmpModel, iPos)
+            iPed = World.CreatePed(iModel, iPos)
         Else
             iPed = World.CreatePed(iPos)
         End If
 
         If iPed <> Nothing And Exists(iPed) Then
-            Dim m1 As New IntergalacticVariables.MissionCharactersCollection
+            Dim missionChar As New IntergalacticVariables.MissionCharactersCollection
 
-            If iVoice <> "" Then iPed.Voice = (iVoice)
+            If iVoice <> "" Then iPed.Voice = iVoice
 
             iPed.BecomeMissionCharacter()
             iPed.CurrentRoom = Player.Character.CurrentRoom
@@ -612,15 +610,14 @@ Public Class KillFrenzy
 
             If iRelationshipGroup <> RelationshipGroup.NoRelationship Then iPed.RelationshipGroup = iRelationshipGroup
 
-            m1.PedHandler = iPed
-            m1.Loaded = True
+            missionChar.PedHandler = iPed
+            missionChar.Loaded = True
 
 
-            m1.AddBlip(BlipIcon.Terrorism_Howitzer_Cannon, BlipColor.White, 1)
-            mission_chars.Add(m1)
+            missionChar.AddBlip(BlipIcon.Terrorism_Howitzer_Cannon, BlipColor.White, 1)
+            mission_chars.Add(missionChar)
 
-            m1 = Nothing
-            iPed = Nothing
+            missionChar = Nothing
             iPed = Nothing
             Return CreateFrenzyCharacter
 
