@@ -198,13 +198,13 @@ Public Module IntergalacticVariables
                 If I_IS_VALID_MISSION_VEHICLE(CInt(Param1)) Then
                     If Param2 = -1 And Game.LocalPlayer.Character.isInVehicle Then
                         If Param3 <> -1 And Param4 <> -1 Then
-                            TaskFollowVehicle(iChar, MISSION_VEHICLES_NEW(CInt(Param1)).CarHandler, Game.LocalPlayer.Character.CurrentVehicle, Param3, CSng(Param4))
+                            TaskFollowVehicle(iChar, MISSION_VEHICLES_NEW(CInt(Param1)).CarHandler, Game.LocalPlayer.Character.CurrentVehicle, Param3, Param4)
                         Else
                             TaskFollowVehicle(iChar, MISSION_VEHICLES_NEW(CInt(Param1)).CarHandler, Game.LocalPlayer.Character.CurrentVehicle)
                         End If
                     ElseIf I_IS_VALID_MISSION_VEHICLE(CInt(Param2)) Then
                         If Param3 <> -1 And Param4 <> -1 Then
-                            TaskFollowVehicle(iChar, MISSION_VEHICLES_NEW(CInt(Param1)).CarHandler, MISSION_VEHICLES_NEW(CInt(Param2)).CarHandler, Param3, CSng(Param4))
+                            TaskFollowVehicle(iChar, MISSION_VEHICLES_NEW(CInt(Param1)).CarHandler, MISSION_VEHICLES_NEW(CInt(Param2)).CarHandler, Param3, Param4)
                         Else
                             TaskFollowVehicle(iChar, MISSION_VEHICLES_NEW(CInt(Param1)).CarHandler, MISSION_VEHICLES_NEW(CInt(Param2)).CarHandler)
                         End If
@@ -307,13 +307,10 @@ Public Module IntergalacticVariables
                 ' result stays 0, which is neither ReturnValues_CharacterActions value.
                 If Param1 <> 0 And Param2 <> 0 And Param3 <> 0 Then
                     Dim iChar = MISSION_PEDS_NEW(iCharIndex).PedHandler
-                    Dim BoolCheck As Boolean = Native.Function.Call(Of Boolean)("IS_CHAR_SHOOTING_IN_AREA", iChar, Param1, Param2, Param3)
-                    If BoolCheck = True Then
-                        ' These literals are SHOOTING_IN_AREA_TRUE and SHOOTING_IN_AREA_FALSE, so
-                        ' keep them in step with that enum.
-                        I_CHARACTER_ACTIONS = 18431000
+                    If Native.Function.Call(Of Boolean)("IS_CHAR_SHOOTING_IN_AREA", iChar, Param1, Param2, Param3) Then
+                        I_CHARACTER_ACTIONS = ReturnValues_CharacterActions.SHOOTING_IN_AREA_TRUE
                     Else
-                        I_CHARACTER_ACTIONS = 18430000
+                        I_CHARACTER_ACTIONS = ReturnValues_CharacterActions.SHOOTING_IN_AREA_FALSE
                     End If
                     iChar = Nothing
                 End If
@@ -349,7 +346,7 @@ Public Module IntergalacticVariables
     ''' unless all three are set. The defaults are follow type 3, speed 59.9 and driving style 3,
     ''' which is StayInLane in FollowDrivingStyle.
     ''' </summary>
-    Public Sub TaskFollowVehicle(ByVal iChar As Ped, ByVal ivehicle1 As Vehicle, ByVal ivehicle2 As Vehicle, Optional ByVal FollowType As Integer = 3, Optional ByVal Speed As Single = 59.9, Optional ByVal iDrivingStyle As Integer = 3)
+    Public Sub TaskFollowVehicle(ByVal iChar As Ped, ByVal ivehicle1 As Vehicle, ByVal ivehicle2 As Vehicle, Optional ByVal FollowType As Integer = 3, Optional ByVal Speed As Single = 59.9, Optional ByVal iDrivingStyle As Integer = FollowDrivingStyle.StayInLane)
 
         If ivehicle1 <> Nothing And ivehicle2 <> Nothing And iChar <> Nothing Then
             ' Shows a 2-second on-screen notice on every call.
@@ -413,23 +410,23 @@ Public Module IntergalacticVariables
                     ' to a street point within 9 units of the target at speed 5.
                     Select Case iType
                         Case 0
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 1, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.SlowDownSoftly), 1000)
                         Case 1
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 6, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.SlowDownHardly), 1000)
                         Case 2
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 4, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.SlowdownHardlyAnTurnLeft), 1000)
                         Case 3
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 5, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.SlowdownHardlyAnTurnRight), 1000)
                         Case 4
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 11, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.SoftTurnLeft), 1000)
                         Case 5
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 11, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.SoftTurnLeft), 1000)
                         Case 6
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 9, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.DriveTowards), 1000)
                         Case 7
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 7, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.TurnsLeft), 1000)
                         Case 9
-                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, 8, 1000)
+                            Native.Function.Call("TASK_CAR_TEMP_ACTION", iChar, iVehicle, CInt(CarTempActions.TUrnsRight), 1000)
                         Case 10
                         Case 21 'follow Vector
                             Native.Function.Call("TASK_CAR_DRIVE_TO_COORD", iChar, _
@@ -618,22 +615,21 @@ Public Module IntergalacticVariables
 
         If iPed <> Nothing Then
 
-            Dim newpedd As New MissionCharactersCollection
-            newpedd.Agility = 100
-            newpedd.Awareness = 100
-            newpedd.PedHandler = iPed
-            newpedd.Loaded = True
-            newpedd.Name = iName
-            newpedd.LastName = iLastName
-            newpedd.AddBlip(BlipIcon.Standard_Green_Question_Mark, BlipColor.White)
-            MISSION_PEDS_NEW.Add(newpedd)
-            ' newpedd is a fresh instance, so IndexOf finds the slot Add just filled, which is the
-            ' last one.
-            iReturn = MISSION_PEDS_NEW.IndexOf(newpedd)
-            WriteData("ADD CHARACTER: " & newpedd.Name, False, "AllTxtFiles.txt")
+            Dim newCharacter As New MissionCharactersCollection
+            newCharacter.Agility = 100
+            newCharacter.Awareness = 100
+            newCharacter.PedHandler = iPed
+            newCharacter.Loaded = True
+            newCharacter.Name = iName
+            newCharacter.LastName = iLastName
+            newCharacter.AddBlip(BlipIcon.Standard_Green_Question_Mark, BlipColor.White)
+            MISSION_PEDS_NEW.Add(newCharacter)
+            ' newCharacter is a fresh instance, so IndexOf finds the slot Add just filled, which is
+            ' the last one.
+            iReturn = MISSION_PEDS_NEW.IndexOf(newCharacter)
+            WriteData("ADD CHARACTER: " & newCharacter.Name, False, "AllTxtFiles.txt")
             WriteData("CREATE MISSION : FINISHED", False, "AllTxtFiles.txt")
-            iReturn = MISSION_PEDS_NEW.IndexOf(newpedd)
-            newpedd = Nothing
+            newCharacter = Nothing
             iPed = Nothing
             Return iReturn
         Else
@@ -1047,8 +1043,7 @@ Public Module IntergalacticVariables
             IsTalking = False
 
             If PedHandler <> Nothing Then
-                Dim iret = Native.Function.Call(Of Boolean)("IS_AMBIENT_SPEECH_PLAYING", PedHandler)
-                Return (iret)
+                Return Native.Function.Call(Of Boolean)("IS_AMBIENT_SPEECH_PLAYING", PedHandler)
             End If
         End Function
 
@@ -1554,16 +1549,15 @@ Public Module IntergalacticVariables
                     End While
 
                     Dim iPackage As GTA.Object = World.CreateObject("cj_coke_pack", Game.LocalPlayer.Character.Position)
-                    If iPackage Is Nothing = False Then
+                    If iPackage IsNot Nothing Then
                         Game.DisplayText("stream LOADED" & Native.Function.Call(Of Boolean)("PLAY_STREAM_FROM_OBJECT", iPackage, 1), 1900)
 
                     End If
                 Case 1
 
-                    Dim aq As Integer = 0
-                    aq = Native.Function.Call(Of Integer)("GET_SOUND_ID") 'You need to wait for this to be equal to a number 
+                    Dim soundId As Integer = Native.Function.Call(Of Integer)("GET_SOUND_ID") 'You need to wait for this to be equal to a number 
 
-                    Native.Function.Call("RELEASE_SOUND_ID", aq)
+                    Native.Function.Call("RELEASE_SOUND_ID", soundId)
                 Case 2
 
 
